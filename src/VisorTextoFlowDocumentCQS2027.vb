@@ -1001,7 +1001,7 @@ finCanExecute:
         objetoLocalPackage = Package.Open(New MemoryStream(), FileMode.Create, FileAccess.ReadWrite)
 
         '' # ===========================================objetoLocalPackageUri===========================================
-        ''Creación *.Xps virtual(pack://temporal.xps).Crear un URI único para tu documento temporal
+        ''Creación *.Xps virtual(pack://temporal.xps).URI fija para el documento temporal
         objetoLocalPackageUri = New Uri("pack://temporal.xps")
         Dim ticket As New PrintTicket With {
                 .PageOrientation = PageOrientation.Portrait
@@ -1011,6 +1011,8 @@ finCanExecute:
         ''Añadido el objetoLocalPackage ReadWrite creado al localPackageURI y apuntando de PackageStore
         ''(Estructura local tabla en memoria del contenido de System.IO.Packaging)
         ''Conecta la dirección virtual asignada Xps al objetoLocalPackage ReadWrite
+        ''La URI es fija: se quita del PackageStore el paquete de la vista previa o grabación anterior.
+        PackageStore.RemovePackage(objetoLocalPackageUri)
         PackageStore.AddPackage(objetoLocalPackageUri, objetoLocalPackage)
 
         ' The XpsDocument is built on the registered package and identified by the same pack

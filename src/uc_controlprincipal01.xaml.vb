@@ -86,7 +86,7 @@ Public Class Uc_ControlPrincipal01
     ''' the typed text is used. The address is then resolved by IpInformacionCQSCODIGOINICIAL and
     ''' its fields are copied to the labels.
     ''' </summary>
-    Private Sub AccionBuscar_Ip()
+    Private Async Sub AccionBuscar_Ip()
 
 
         Try
@@ -104,7 +104,7 @@ Public Class Uc_ControlPrincipal01
 
             If String.IsNullOrWhiteSpace(Me.TextBoxDireccionIp.Text) = True Then
                 Dim miObjeto As New ObtenerIpPublica
-                miObjeto.AccionButtonEjecutar()
+                Await miObjeto.AccionButtonEjecutar()
                 temp01 = miObjeto.IpPublica
             Else
                 temp01 = TextBoxDireccionIp.Text

@@ -149,6 +149,12 @@ Namespace LayerModelo
 
         'Campo interno para el evento estándar CanExecuteChanged
         Private campoCanExecuteAnterior As Boolean = True
+
+        ''' <summary>
+        ''' Address of the IP information service, {0} being the address looked up. A setting, so
+        ''' tests and runs can point it at another service.
+        ''' </summary>
+        Public Shared Property UrlServicioInformacionIP As String = "https://ipinfo.io/{0}/json"
 #End Region
 
 #Region "CONSTRUCTORES"
@@ -241,7 +247,7 @@ Namespace LayerModelo
             ' Any failure in the request, the read or the parsing is caught below and rethrown as
             ' a new exception.
             Try
-                Dim request As HttpWebRequest = HttpWebRequest.Create(String.Format("https://ipinfo.io/{0}/json", Me.DireccionIP))
+                Dim request As HttpWebRequest = HttpWebRequest.Create(String.Format(UrlServicioInformacionIP, Me.DireccionIP))
                 request.Method = "GET"
 
                 ' GetResponse blocks the calling thread until the reply arrives. A non-success

@@ -32,9 +32,10 @@ Public Class ObtenerIpPublica
     Private tokenCancellation As CancellationToken = sourceCancellationToken.Token
 
     ''' <summary>
-    ''' Each entry becomes one concurrent lookup, so every call starts eight tasks.
+    ''' Each entry becomes one concurrent lookup, so by default every call starts eight tasks. A setting, so
+    ''' tests and runs can point it at other services.
     ''' </summary>
-    Private Shared ReadOnly ServiciosProveedoresIP As String() =
+    Public Shared Property ServiciosProveedoresIP As String() =
     {
         "https://api.ipify.org",
         "https://ipify.org",
@@ -72,10 +73,9 @@ Public Class ObtenerIpPublica
     End Sub
 
     ''' <summary>
-    ''' Async Sub, so callers cannot await it. IpPublica is final only once the method has run past
-    ''' its last Await.
+    ''' Returns a Task that callers await; IpPublica is final once it has completed.
     ''' </summary>
-    Public Async Sub AccionButtonEjecutar()
+    Public Async Function AccionButtonEjecutar() As Task
         ' The old source is disposed and a fresh one is made, so a token cancelled by an earlier
         ' run cannot stop the new lookups at once.
         sourceCancellationToken.Dispose()
@@ -86,11 +86,13 @@ Public Class ObtenerIpPublica
 
         For Each Servicio In ServiciosProveedoresIP
             ObjClaseBuscadorIpEnServidor = New ObtenerIPDesdeServicioAsyncTask(Cliente, Servicio, progress, tokenCancellation)
+            ' Each task runs the searcher of its own iteration, not the field the loop reassigns.
+            Dim buscador As ObtenerIPDesdeServicioAsyncTask = ObjClaseBuscadorIpEnServidor
             ' Tasks are created cold and started together below. Each returns its searcher so the
             ' loop can read EstadoHilo and IpPublica.
             Dim nuevatask As New Task(Of ObtenerIPDesdeServicioAsyncTask)(Function()
-                                                                              ObjClaseBuscadorIpEnServidor.ExecuteTask()
-                                                                              Return ObjClaseBuscadorIpEnServidor
+                                                                              buscador.ExecuteTask()
+                                                                              Return buscador
                                                                           End Function)
             listTareas.Add(nuevatask)
         Next
@@ -162,7 +164,7 @@ Public Class ObtenerIpPublica
         End If
 
 
-    End Sub
+    End Function
 
 End Class
 

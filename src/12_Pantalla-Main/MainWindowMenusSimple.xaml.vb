@@ -54,34 +54,41 @@ Class MainWindowMenusSimple
     End Sub
 
     Private Sub MenuEdicionCutCmd_Executed(sender As Object, e As Input.ExecutedRoutedEventArgs)
-
+        Me.ControlPrincipal.TextBoxDireccionIp.Cut()
+        e.Handled = True
     End Sub
 
     Private Sub MenuEdicionCopyCmd_Executed(sender As Object, e As Input.ExecutedRoutedEventArgs)
-
+        Me.ControlPrincipal.TextBoxDireccionIp.Copy()
+        e.Handled = True
     End Sub
 
     Private Sub MenuEdicionCopyAllCmd_Executed(sender As Object, e As Input.ExecutedRoutedEventArgs)
-
+        Clipboard.SetText(Me.ControlPrincipal.TextBoxDireccionIp.Text)
+        e.Handled = True
     End Sub
 
     Private Sub MenuEdicionPasteCmd_Executed(sender As Object, e As Input.ExecutedRoutedEventArgs)
-
+        Me.ControlPrincipal.TextBoxDireccionIp.Paste()
+        e.Handled = True
     End Sub
 
     Private Sub MenuEdicionDeleteCmd_Executed(sender As Object, e As Input.ExecutedRoutedEventArgs)
-
+        Me.ControlPrincipal.TextBoxDireccionIp.SelectedText = String.Empty
+        e.Handled = True
     End Sub
 
     Private Sub MenuEdicionSelectAllCmd_Executed(sender As Object, e As Input.ExecutedRoutedEventArgs)
-
+        Me.ControlPrincipal.TextBoxDireccionIp.SelectAll()
+        e.Handled = True
     End Sub
 
     ''' <summary> Utilizado para Cortar el Menú Edición / Cortar,
     ''' y el Botón sólo si hay texto seleccionado en el
     ''' Textbox </summary>
     Private Sub OpcionMenuTieneQueHaberTextoSeleccionadoCmd_CanExecute(sender As Object, e As Input.CanExecuteRoutedEventArgs)
-
+        e.CanExecute = Me.ControlPrincipal.TextBoxDireccionIp.SelectionLength > 0
+        e.Handled = True
     End Sub
 
     ''' <summary> Utilizado para
@@ -90,11 +97,13 @@ Class MainWindowMenusSimple
     ''' y en los Botones cuando en el Textbox hay algún texto (ya que esto textbox se puede copiar completamente)
     ''' </summary>
     Private Sub OpcionMenuDebeHaberAlgunTextoEnElTextBox_CanExecute(sender As Object, e As Input.CanExecuteRoutedEventArgs)
-
+        e.CanExecute = Me.ControlPrincipal.TextBoxDireccionIp.Text.Length > 0
+        e.Handled = True
     End Sub
 
     Private Sub OpcionMenuSiempreSeEjecutaCmd_CanExecute(sender As Object, e As Input.CanExecuteRoutedEventArgs)
-
+        e.CanExecute = True
+        e.Handled = True
     End Sub
 
     Private Sub MenuVentanaSiempreVisibleCmd_Executed(sender As Object, e As Input.ExecutedRoutedEventArgs)
