@@ -35,9 +35,9 @@ Public Class CodigoBasicoPytonTraducidoINFORMATIVO
                     Dim jsonResponse = reader.ReadToEnd()
                     Using jsonData As JsonDocument = JsonDocument.Parse(jsonResponse)
 
-                        ' GetProperty throws when "org" is absent, and the Catch then turns that
-                        ' into an "Error: " result.
-                        resultadoTestString = jsonData.RootElement.GetProperty("org").GetString()
+                        ' An absent "org" reads as Nothing and gives "No encontrado" below.
+                        Dim campoOrg As JsonElement
+                        resultadoTestString = If(jsonData.RootElement.TryGetProperty("org", campoOrg), campoOrg.GetString(), Nothing)
 
                         'Devolver si llega vacío "No encontrado"
                         If String.IsNullOrWhiteSpace(resultadoTestString) Then

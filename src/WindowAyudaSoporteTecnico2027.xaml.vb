@@ -50,8 +50,8 @@ Public Class WindowAyudaSoporteTecnico2027
 
     Private Sub Window_MouseDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)
         ' With WindowStyle None there is no title bar, so DragMove is what lets the user move the
-        ' window.
-        DragMove()
+        ' window. DragMove needs the left button down; the right button closes the window.
+        If e.ChangedButton = MouseButton.Left Then DragMove()
     End Sub
 
     Private Sub Window_MouseRightButtonDown(sender As Object, e As MouseButtonEventArgs)

@@ -54,7 +54,7 @@ Public Class WindowMuestraFotoJalvavel2027
 
     Private Sub Window_MouseDown(sender As Object, e As MouseButtonEventArgs)
 
-        DragMove()
+        If e.ChangedButton = MouseButton.Left Then DragMove()
 
         e.Handled = True
 

@@ -63,8 +63,8 @@ Public Class WindowAyudaAcercaDe
 
     Private Sub Window_MouseDown(sender As Object, e As Input.MouseButtonEventArgs)
         ' The window uses WindowStyle None and has no title bar, so pressing the mouse on its
-        ' surface is how it is moved.
-        Me.DragMove()
+        ' surface is how it is moved. DragMove needs the left button down.
+        If e.ChangedButton = MouseButton.Left Then Me.DragMove()
     End Sub
 
     ''' <summary>

@@ -68,6 +68,9 @@ Public Class PruebasIp
             Assert.Equal("No encontrado", laIp.Hostname)
             Assert.Equal("No encontrado", laIp.Proveedor)
             Assert.Equal("Sevilla", laIp.Ciudad)
+            ' The response has no "postal" field: it reads as not found, and the fields after it are filled.
+            Assert.Equal("No encontrado", laIp.CodigoPostal)
+            Assert.Equal("Europe/Madrid", laIp.HusoHorario)
         End Using
         Dim errorDeBusqueda = Assert.Throws(Of Exception)(Sub() IpInformacionCQSCODIGOINICIAL.Create("no-es-una-ip").Execute())
         Assert.StartsWith("Error: ", errorDeBusqueda.Message)
@@ -88,6 +91,20 @@ Public Class PruebasIp
         buscador = New ObtenerIpPublica()
         Await buscador.AccionButtonEjecutar()
         Assert.Equal("00.00.00.00", buscador.IpPublica)
+
+        ' A service that never answers: while it waits, the search must not spin (the window would
+        ' freeze), which shows as memory allocated over and over.
+        Dim servicioMudo As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        servicioMudo.Start()
+        ObtenerIpPublica.ServiciosProveedoresIP = {$"http://127.0.0.1:{CType(servicioMudo.LocalEndpoint, IPEndPoint).Port}/"}
+        buscador = New ObtenerIpPublica()
+        Dim busqueda As Task = buscador.AccionButtonEjecutar()
+        Dim memoriaAntes As Long = GC.GetTotalAllocatedBytes()
+        Await Task.Delay(500)
+        Assert.InRange(GC.GetTotalAllocatedBytes() - memoriaAntes, 0, 10000000)
+        servicioMudo.Stop()
+        Await busqueda
+        Assert.Equal("00.00.00.00", buscador.IpPublica)
     End Function
 
     <Fact>
@@ -98,6 +115,8 @@ Public Class PruebasIp
             Assert.Equal(ObtenerIPDesdeServicioAsyncTask.ResultadoTask.FinIpPublicaErronea, buscador.EstadoHilo)
             Await buscador.ObtenerIPDesdeServicio(cliente, servidor.Direccion & "no-es-una-ip/json", Nothing, CancellationToken.None)
             Assert.Equal(ObtenerIPDesdeServicioAsyncTask.ResultadoTask.FinError, buscador.EstadoHilo)
+            Await buscador.ObtenerIPDesdeServicio(cliente, servidor.Direccion, Nothing, New CancellationToken(True))
+            Assert.Equal(ObtenerIPDesdeServicioAsyncTask.ResultadoTask.Cancelado, buscador.EstadoHilo)
         End Using
     End Function
 

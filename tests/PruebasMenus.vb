@@ -20,6 +20,7 @@ Public Class PruebasMenus
             Assert.Equal($"Versión: {version.Major}.{version.Minor}.{version.Build}.{version.MinorRevision}", info.VersionCuatroCifras)
             Assert.StartsWith($"Dirección IP - Versión: {version.Major}.{version.Minor} - ", info.GetNombreVersionFechaCompilacion)
         End Using
+        Assert.Equal(version.ToString(), (New LeerAssemblyInfo2027).AssemblyVersion())
         ' Without a title, the window title is the entry assembly's name.
         Using info = GetVersionInfo2027.CreateNew()
             Assert.Equal(info.NombreEnsamblado, info.TituloVentana)

@@ -284,38 +284,37 @@ Namespace LayerModelo
                             '    timezone: huso horario
                             '    readme: Otra información relevante
 
-                            Me.Hostname = root.GetProperty("hostname").GetString
-                            ' Only a JSON null is replaced by "No encontrado". A field missing
-                            ' from the response makes GetProperty throw, and a non-string value
-                            ' makes GetString throw. Either one ends the lookup through the catch
-                            ' block; properties assigned before that point keep their new values
-                            ' and the rest stay unchanged.
+                            ' A field missing from the response reads as Nothing, like a JSON
+                            ' null, and is replaced by "No encontrado". A non-string value makes
+                            ' GetString throw, which ends the lookup through the catch block;
+                            ' properties assigned before that point keep their new values and the
+                            ' rest stay unchanged.
+                            Dim campo As JsonElement
+                            Me.Hostname = If(root.TryGetProperty("hostname", campo), campo.GetString, Nothing)
                             If Me.Hostname Is Nothing Then Me.Hostname = "No encontrado"
 
-                            Me.Ciudad = root.GetProperty("city").GetString
+                            Me.Ciudad = If(root.TryGetProperty("city", campo), campo.GetString, Nothing)
                             If Me.Ciudad Is Nothing Then Me.Ciudad = "No encontrado"
 
-                            Me.Region = root.GetProperty("region").GetString
+                            Me.Region = If(root.TryGetProperty("region", campo), campo.GetString, Nothing)
                             If Me.Region Is Nothing Then Me.Region = "No encontrado"
 
-                            Me.Pais = root.GetProperty("country").GetString
+                            Me.Pais = If(root.TryGetProperty("country", campo), campo.GetString, Nothing)
                             If Me.Pais Is Nothing Then Me.Pais = "No encontrado"
 
-                            Me.Latitud_Longitud = root.GetProperty("loc").GetString
+                            Me.Latitud_Longitud = If(root.TryGetProperty("loc", campo), campo.GetString, Nothing)
                             If Me.Latitud_Longitud Is Nothing Then Me.Latitud_Longitud = "No encontrado"
 
-                            Me.Proveedor = root.GetProperty("org").GetString
+                            Me.Proveedor = If(root.TryGetProperty("org", campo), campo.GetString, Nothing)
                             If Me.Proveedor Is Nothing Then Me.Proveedor = "No encontrado"
 
-                            Me.CodigoPostal = root.GetProperty("postal").GetString
+                            Me.CodigoPostal = If(root.TryGetProperty("postal", campo), campo.GetString, Nothing)
                             If Me.CodigoPostal Is Nothing Then Me.CodigoPostal = "No encontrado"
 
-                            Me.HusoHorario = root.GetProperty("timezone").GetString
+                            Me.HusoHorario = If(root.TryGetProperty("timezone", campo), campo.GetString, Nothing)
                             If Me.HusoHorario Is Nothing Then Me.HusoHorario = "No encontrado"
 
-                            ' Readme is read last, so a response without a "readme" field still
-                            ' updates every other property before the lookup fails.
-                            Me.Readme = root.GetProperty("readme").GetString
+                            Me.Readme = If(root.TryGetProperty("readme", campo), campo.GetString, Nothing)
                             If Me.Readme Is Nothing Then Me.Readme = "No encontrado"
                         End Using
                     End Using
@@ -323,7 +322,7 @@ Namespace LayerModelo
             Catch ex As Exception
                 ' Only the original message is carried over, prefixed with "Error: ", and no inner
                 ' exception is attached. Callers therefore see a plain Exception whatever the
-                ' original type was, for example WebException or KeyNotFoundException.
+                ' original type was, for example WebException or InvalidOperationException.
                 Throw New Exception("Error: " & ex.Message)
             End Try
         End Sub
@@ -440,9 +439,8 @@ Namespace LayerModelo
         ''' <summary>
         ''' Tracks how the run ended: EnEspera from the constructors, ProcesoIniciado once
         ''' ObtenerIPDesdeServicio starts, then Cancelado, FinCorrecto, FinIpPublicaErronea or
-        ''' FinError. When a cancellation check point leaves through Exit Try, no end state is
-        ''' written and the value stays ProcesoIniciado. The public setter also lets callers change
-        ''' it.
+        ''' FinError. A cancellation check point that finds the token cancelled ends in Cancelado.
+        ''' The public setter also lets callers change it.
         ''' </summary>
         Public Property EstadoHilo() As ResultadoTask
             Get
@@ -603,16 +601,16 @@ Namespace LayerModelo
             Dim parDireccionIPSalida As String = "0.0.0.0"
 
             ' Each check point compares the token with Nothing, which for this structure means the
-            ' default token. A cancelled token makes Exit Try jump past the catch blocks straight
-            ' to the return, without setting Cancelado.
+            ' default token. A cancelled token throws OperationCanceledException, which the catch
+            ' below records as Cancelado.
             Try
 
                 'Hacer una petición de consulta al servicio web para averiguar la IP Pública
                 If paramProgress IsNot Nothing Then paramProgress.Report(String.Format("[ProcesoIniciado....] Interrogando al servicio web {0} - ", paramServicioWeb))
 
                 ' *** PUNTO 1 DE CONTROL DE CANCELACIÓN ******************
-                ' - Inmediatamente antes de hacer la llamada al servicio WEB, pero al ser la primera vez que se pasa por aquí, aún no hay que recoger la excepción de Cancelación
-                If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then Exit Try
+                ' - Inmediatamente antes de hacer la llamada al servicio WEB
+                If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then paramTokenCancelacion.ThrowIfCancellationRequested()
                 ' GetAsync receives the token, so cancelling during the request raises
                 ' OperationCanceledException, which the catch below records as Cancelado. An
                 ' HttpClient timeout surfaces as TaskCanceledException, which derives from it, so
@@ -626,8 +624,8 @@ Namespace LayerModelo
                     If paramProgress IsNot Nothing Then paramProgress.Report(String.Format("[ProcesoIniciado....] Interrogando al servicio web {0} - ", paramServicioWeb))
 
                     ' *** PUNTO 2 DE CONTROL DE CANCELACIÓN ******************
-                    ' - Si se ha solicitado la cancelación, se sale del bloque try sin continuar
-                    If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then Exit Try
+                    ' - Si se ha solicitado la cancelación, se lanza la excepción de Cancelación
+                    If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then paramTokenCancelacion.ThrowIfCancellationRequested()
 
                     'Si el mensaje HTTP obtuvo cualquier código que indique éxito en la respuesta, se procede a analizar cuerpo del mensaje, en caso contrario se produce una excepción
                     parHttpResponse.EnsureSuccessStatusCode()
@@ -641,7 +639,7 @@ Namespace LayerModelo
                     If paramProgress IsNot Nothing Then paramProgress.Report(String.Format("[Ip Recibida.........] Interrogando al servicio web {0} - IpPublica: {1}", paramServicioWeb, parDireccionIPSalida))
 
                     ' *** PUNTO 4 DE CONTROL DE CANCELACIÓN ******************
-                    If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then Exit Try
+                    If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then paramTokenCancelacion.ThrowIfCancellationRequested()
 
                     ' *** A PARTIR DE AQUI EL CÓDIGO QUE SUBSISTE AHORA PUEDE SER SILENCIOSO CUANDO HAY CANCELACIÓN, SE PUEDEN LANZAR EXCEPCIONES SIN SER RECOGIDAS.
 
@@ -653,7 +651,7 @@ Namespace LayerModelo
                     If Net.IPAddress.TryParse(parDireccionIPSalida, parIpPublica) Then
                         If paramProgress IsNot Nothing Then paramProgress.Report(String.Format("[FinCorrecto........] Interrogando al servicio web {0} - IpPublica: {1}", paramServicioWeb, parDireccionIPSalida))
                         ' *** PUNTO 5 DE CONTROL DE CANCELACIÓN ******************
-                        If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then Exit Try
+                        If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then paramTokenCancelacion.ThrowIfCancellationRequested()
 
                         ' Stores the trimmed text, not the parsed address, so the value keeps
                         ' whatever form the service sent.
@@ -665,7 +663,7 @@ Namespace LayerModelo
                         ' cancellation comes in between.
                         If paramProgress IsNot Nothing Then paramProgress.Report(String.Format("[FinIpPublicaErronea] Interrogando al servicio web {0} - ", paramServicioWeb))
                         ' *** PUNTO 6 DE CONTROL DE CANCELACIÓN ******************
-                        If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then Exit Try
+                        If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then paramTokenCancelacion.ThrowIfCancellationRequested()
 
                         Me.EstadoHilo = ResultadoTask.FinIpPublicaErronea
 

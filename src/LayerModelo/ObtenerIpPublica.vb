@@ -88,10 +88,10 @@ Public Class ObtenerIpPublica
             ObjClaseBuscadorIpEnServidor = New ObtenerIPDesdeServicioAsyncTask(Cliente, Servicio, progress, tokenCancellation)
             ' Each task runs the searcher of its own iteration, not the field the loop reassigns.
             Dim buscador As ObtenerIPDesdeServicioAsyncTask = ObjClaseBuscadorIpEnServidor
-            ' Tasks are created cold and started together below. Each returns its searcher so the
-            ' loop can read EstadoHilo and IpPublica.
+            ' Tasks are created cold and started together below. Each waits for its lookup to end
+            ' and returns its searcher so the loop can read EstadoHilo and IpPublica.
             Dim nuevatask As New Task(Of ObtenerIPDesdeServicioAsyncTask)(Function()
-                                                                              buscador.ExecuteTask()
+                                                                              buscador.ObtenerIPDesdeServicio().Wait()
                                                                               Return buscador
                                                                           End Function)
             listTareas.Add(nuevatask)

@@ -206,7 +206,7 @@ Namespace Util.Menus
 
         ''' <summary>
         ''' Starts a process for paramUrl. On any failure, including blank input, it shows the
-        ''' details in a modal error box and does not let the exception leave the method.
+        ''' details in a modal error box and then rethrows the exception.
         ''' </summary>
         Private Shared Sub HacerTrabajoLanzarUrl(paramUrl As String)
             Try
@@ -223,7 +223,8 @@ Namespace Util.Menus
                 Dim infoProcesoProceso As New ProcessStartInfo(paramUrl) With {
                     .UseShellExecute = True}
 
-                Dim processInfo = System.Diagnostics.Process.Start(infoProcesoProceso)
+                Using processInfo = System.Diagnostics.Process.Start(infoProcesoProceso)
+                End Using
 
             Catch ex As Exception
                 Dim mensajeFinal As String = String.Empty
@@ -262,6 +263,8 @@ Namespace Util.Menus
 
                 ' Blocks the calling thread until the user dismisses the box.
                 MessageBox.Show(mensajeFinal, "ERROR", MessageBoxButton.OK, MessageBoxImage.[Error])
+                ' Rethrown after the box, so Execute records the failure.
+                Throw
             End Try
 
         End Sub

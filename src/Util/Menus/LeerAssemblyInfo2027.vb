@@ -4,7 +4,8 @@ Namespace Util.Menus
     ''' <summary>
     ''' Reads the descriptive attributes of the assembly this class is compiled into and returns
     ''' each one as display text. Every public method follows one pattern: it fetches one attribute
-    ''' type through GetAssemblyAttribute and returns its text. It substitutes a fixed "no value"
+    ''' type through GetAssemblyAttribute (AssemblyVersion through the assembly's name) and returns
+    ''' its text. It substitutes a fixed "no value"
     ''' message when that text is blank, and a message naming the attribute type when the attribute
     ''' is absent. No state is kept, so the methods can be called in any order and as often as
     ''' needed.
@@ -153,12 +154,12 @@ Namespace Util.Menus
         End Function
 
         ''' <summary>
-        ''' Returns the Version string of AssemblyVersionAttribute as text, without parsing it into
-        ''' a version number.
+        ''' Returns the assembly version as text. The compiler does not keep AssemblyVersionAttribute
+        ''' as a custom attribute but writes it into the assembly's name, so it is read from there.
         ''' </summary>
         Public Function AssemblyVersion() As String
             Dim assemblyAtributoVersion As String = String.Empty
-            Dim attributoVersion As AssemblyVersionAttribute = GetAssemblyAttribute(Of AssemblyVersionAttribute)()
+            Dim attributoVersion As New AssemblyVersionAttribute(Assembly.GetExecutingAssembly().GetName().Version.ToString())
             If attributoVersion IsNot Nothing Then
                 assemblyAtributoVersion = attributoVersion.Version
                 If String.IsNullOrWhiteSpace(assemblyAtributoVersion) Then
