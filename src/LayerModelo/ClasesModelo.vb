@@ -600,9 +600,8 @@ Namespace LayerModelo
             'Inicializar la dirección de salida.
             Dim parDireccionIPSalida As String = "0.0.0.0"
 
-            ' Each check point compares the token with Nothing, which for this structure means the
-            ' default token. A cancelled token throws OperationCanceledException, which the catch
-            ' below records as Cancelado.
+            ' At each check point a cancelled token throws OperationCanceledException, which the
+            ' catch below records as Cancelado. The default token is never cancelled.
             Try
 
                 'Hacer una petición de consulta al servicio web para averiguar la IP Pública
@@ -610,7 +609,7 @@ Namespace LayerModelo
 
                 ' *** PUNTO 1 DE CONTROL DE CANCELACIÓN ******************
                 ' - Inmediatamente antes de hacer la llamada al servicio WEB
-                If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then paramTokenCancelacion.ThrowIfCancellationRequested()
+                paramTokenCancelacion.ThrowIfCancellationRequested()
                 ' GetAsync receives the token, so cancelling during the request raises
                 ' OperationCanceledException, which the catch below records as Cancelado. An
                 ' HttpClient timeout surfaces as TaskCanceledException, which derives from it, so
@@ -625,7 +624,7 @@ Namespace LayerModelo
 
                     ' *** PUNTO 2 DE CONTROL DE CANCELACIÓN ******************
                     ' - Si se ha solicitado la cancelación, se lanza la excepción de Cancelación
-                    If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then paramTokenCancelacion.ThrowIfCancellationRequested()
+                    paramTokenCancelacion.ThrowIfCancellationRequested()
 
                     'Si el mensaje HTTP obtuvo cualquier código que indique éxito en la respuesta, se procede a analizar cuerpo del mensaje, en caso contrario se produce una excepción
                     parHttpResponse.EnsureSuccessStatusCode()
@@ -639,7 +638,7 @@ Namespace LayerModelo
                     If paramProgress IsNot Nothing Then paramProgress.Report(String.Format("[Ip Recibida.........] Interrogando al servicio web {0} - IpPublica: {1}", paramServicioWeb, parDireccionIPSalida))
 
                     ' *** PUNTO 4 DE CONTROL DE CANCELACIÓN ******************
-                    If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then paramTokenCancelacion.ThrowIfCancellationRequested()
+                    paramTokenCancelacion.ThrowIfCancellationRequested()
 
                     ' *** A PARTIR DE AQUI EL CÓDIGO QUE SUBSISTE AHORA PUEDE SER SILENCIOSO CUANDO HAY CANCELACIÓN, SE PUEDEN LANZAR EXCEPCIONES SIN SER RECOGIDAS.
 
@@ -651,7 +650,7 @@ Namespace LayerModelo
                     If Net.IPAddress.TryParse(parDireccionIPSalida, parIpPublica) Then
                         If paramProgress IsNot Nothing Then paramProgress.Report(String.Format("[FinCorrecto........] Interrogando al servicio web {0} - IpPublica: {1}", paramServicioWeb, parDireccionIPSalida))
                         ' *** PUNTO 5 DE CONTROL DE CANCELACIÓN ******************
-                        If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then paramTokenCancelacion.ThrowIfCancellationRequested()
+                        paramTokenCancelacion.ThrowIfCancellationRequested()
 
                         ' Stores the trimmed text, not the parsed address, so the value keeps
                         ' whatever form the service sent.
@@ -663,7 +662,7 @@ Namespace LayerModelo
                         ' cancellation comes in between.
                         If paramProgress IsNot Nothing Then paramProgress.Report(String.Format("[FinIpPublicaErronea] Interrogando al servicio web {0} - ", paramServicioWeb))
                         ' *** PUNTO 6 DE CONTROL DE CANCELACIÓN ******************
-                        If Not paramTokenCancelacion = Nothing AndAlso paramTokenCancelacion.IsCancellationRequested Then paramTokenCancelacion.ThrowIfCancellationRequested()
+                        paramTokenCancelacion.ThrowIfCancellationRequested()
 
                         Me.EstadoHilo = ResultadoTask.FinIpPublicaErronea
 

@@ -5,10 +5,9 @@ Namespace Util.Menus
     ''' Reads the descriptive attributes of the assembly this class is compiled into and returns
     ''' each one as display text. Every public method follows one pattern: it fetches one attribute
     ''' type through GetAssemblyAttribute (AssemblyVersion through the assembly's name) and returns
-    ''' its text. It substitutes a fixed "no value"
-    ''' message when that text is blank, and a message naming the attribute type when the attribute
-    ''' is absent. No state is kept, so the methods can be called in any order and as often as
-    ''' needed.
+    ''' its text. It substitutes a fixed "no value" message when that text is blank, and a message
+    ''' naming the attribute type when the attribute is absent. No state is kept, so the methods can
+    ''' be called in any order and as often as needed.
     ''' </summary>
     Public Class LeerAssemblyInfo2027
 
