@@ -12,7 +12,7 @@ Partial Public Class Application
     Public Sub InitializeComponent()
         If Not _contentLoaded Then
             _contentLoaded = true
-            Me.StartupUri = New Global.System.Uri("12_Pantalla-Main\MainWindowMenusSimple.xaml", Global.System.UriKind.Relative)
+            Me.StartupUri = New Global.System.Uri("MainWindowMenusSimple.xaml", Global.System.UriKind.Relative)
             
             'Import the resource file into the application's resources.
             Dim resourceLocater As Global.System.Uri = New Global.System.Uri("/H_DireccionIP;component/application.xaml", Global.System.UriKind.Relative)
