@@ -74,7 +74,7 @@ Friend Class VisorTextoFlowDocumentCQS2027
         _ResultadoValidacion = New System.Windows.Controls.ValidationResult(paramIsValid, paramErrorContent)
     End Sub
 
-    '#####<BLOQUE INICIO CAMPO JAYZON VO 001 "TEXTO DE ENTRADA">##########
+    '#####<BLOQUE INICIO CAMPO JSON VO 001 "TEXTO DE ENTRADA">##########
     <JsonIgnoreAttribute()> _
     Private campoValorEntradaString As String
 
@@ -91,9 +91,9 @@ Friend Class VisorTextoFlowDocumentCQS2027
             campoValorEntradaString = value
         End Set
     End Property
-    '#####<BLOQUE FIN CAMPO JAYZON VO 001 "TEXTO DE ENTRADA">#############
+    '#####<BLOQUE FIN CAMPO JSON VO 001 "TEXTO DE ENTRADA">#############
 
-    '#####<BLOQUE INICIO CAMPO JAYZON VO 002 "TEXTO DE SALIDA">##########
+    '#####<BLOQUE INICIO CAMPO JSON VO 002 "TEXTO DE SALIDA">##########
     <JsonIgnoreAttribute()> _
     Private campoValorSalidaString As String
 
@@ -117,7 +117,7 @@ Friend Class VisorTextoFlowDocumentCQS2027
     End Function
     '#####<BLOQUE FIN -'COMILLAS_DOBLES()'- FUNCIÓN AUXILIAR STATIC> #########
 
-    '#####<BLOQUE FIN CAMPO JAYZON VO 002 "TEXTO DE SALIDA">############
+    '#####<BLOQUE FIN CAMPO JSON VO 002 "TEXTO DE SALIDA">############
 
     '####<BLOQUE FIN - CONJUNTO DE CAMPOS VALUEOBJECT>#########
 
