@@ -14,9 +14,9 @@ Class MainWindowMenusSimple
 
         ' Execute runs before GetTextoCopyright is read, and the Using block disposes the object
         ' as soon as the text has been copied into the status bar.
-        Using veces As New StatusBarTextoCopyrightCQS()
-            veces.Execute()
-            Me.StatusBarItemCopyright.Text = veces.GetTextoCopyright
+        Using textoCopyrightCQS As New StatusBarTextoCopyrightCQS()
+            textoCopyrightCQS.Execute()
+            Me.StatusBarItemCopyright.Text = textoCopyrightCQS.GetTextoCopyright
         End Using
 
     End Sub
@@ -34,10 +34,9 @@ Class MainWindowMenusSimple
     End Sub
 
     ''' <summary>
-    ''' The XAML binds this handler as the CanExecute of ApplicationCommands.Print, not of New, so
-    ''' it decides whether Imprimir is enabled.
+    ''' The CanExecute of ApplicationCommands.Print: it decides whether Imprimir is enabled.
     ''' </summary>
-    Private Sub MenuFicheroNewCmd_CanExecute(sender As Object, e As Input.CanExecuteRoutedEventArgs)
+    Private Sub MenuFicheroPrintCmd_CanExecute(sender As Object, e As Input.CanExecuteRoutedEventArgs)
 
         ' No se puede Imprimir Documento si el
         ' texto de partida está vacio

@@ -10,7 +10,7 @@ Imports System.Windows.Input
 ''' the Close command and opens a web page from its hyperlinks. On Initialized, the reader switches
 ''' to continuous scroll through ZViewingMode, and both properties pass straight through to the
 ''' named FlowDocumentReader. Both hyperlinks share one Click handler, which hands the clicked
-''' element to ExecuteHypeLink to start the default shell handler. Any failure there ends in a
+''' element to ExecuteHyperLink to start the default shell handler. Any failure there ends in a
 ''' message box rather than an exception.
 ''' </summary>
 Public Class WindowAyudaLicencia2027
@@ -21,7 +21,7 @@ Public Class WindowAyudaLicencia2027
 
     End Sub
 
-    Private Sub MainWindow_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
+    Private Sub Window_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
 
         InicializacionCamposFormulario()
 
@@ -71,11 +71,11 @@ Public Class WindowAyudaLicencia2027
 
     Private Sub HiperlinkVerLicencia_Click(sender As Object, e As RoutedEventArgs)
 
-        Call ExecuteHypeLink(sender)
+        Call ExecuteHyperLink(sender)
 
     End Sub
 
-    Private Sub ExecuteHypeLink(sender As Object)
+    Private Sub ExecuteHyperLink(sender As Object)
 
         Dim xUrl As String = "http://www.autor-programa.example"
 

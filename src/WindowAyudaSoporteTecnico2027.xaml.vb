@@ -9,7 +9,7 @@ Imports System.Windows.Input
 ''' Shows the technical-support page in a frameless window that the user drags by pressing anywhere
 ''' and closes with the exit button's Close command or a right-click. On Initialized, only the
 ''' support label of the three stacked messages is left visible. The hyperlink's Click goes through
-''' ExecuteHypeLink. It opens the link's NavigateUri with the shell, or the default vendor address
+''' ExecuteHyperLink. It opens the link's NavigateUri with the shell, or the default vendor address
 ''' when none is set, and reports any failure in a message box.
 ''' </summary>
 Public Class WindowAyudaSoporteTecnico2027
@@ -24,7 +24,7 @@ Public Class WindowAyudaSoporteTecnico2027
 
     End Sub
 
-    Private Sub MainWindow_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
+    Private Sub Window_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
 
         InicializacionCamposFormulario()
 
@@ -62,10 +62,10 @@ Public Class WindowAyudaSoporteTecnico2027
 
     Private Sub HiperlinkVerLicencia_Click(sender As Object, e As RoutedEventArgs)
 
-        Call ExecuteHypeLink(sender)
+        Call ExecuteHyperLink(sender)
 
     End Sub
-    Private Sub ExecuteHypeLink(sender As Object)
+    Private Sub ExecuteHyperLink(sender As Object)
 
         Dim xUrl As String = "https://www.microsoft.com"
 

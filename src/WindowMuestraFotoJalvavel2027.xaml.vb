@@ -14,7 +14,7 @@ Imports System.Windows.Input
 ''' </summary>
 Public Class WindowMuestraFotoJalvavel2027
 
-    Private Sub MainWindow_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
+    Private Sub Window_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
 
         InicializacionCamposFormulario()
 

@@ -100,21 +100,21 @@ Public Class Uc_ControlPrincipal01
             Me.Button_Borrar_Ip.IsEnabled = False
             Me.Button_Buscar_Ip.IsEnabled = False
 
-            Dim temp01 As String
+            Dim direccionIp As String
 
             If String.IsNullOrWhiteSpace(Me.TextBoxDireccionIp.Text) = True Then
-                Dim miObjeto As New ObtenerIpPublica
-                Await miObjeto.AccionButtonEjecutar()
-                temp01 = miObjeto.IpPublica
+                Dim buscadorIpPublica As New ObtenerIpPublica
+                Await buscadorIpPublica.AccionButtonEjecutar()
+                direccionIp = buscadorIpPublica.IpPublica
             Else
-                temp01 = TextBoxDireccionIp.Text
+                direccionIp = TextBoxDireccionIp.Text
             End If
 
             ' The address is stored before the lookup, so it stays set if Execute throws, while
             ' InformeIpPublica stays empty.
-            _IpPublica = temp01
+            _IpPublica = direccionIp
 
-            Using laIp As IpInformacionCQSCODIGOINICIAL = IpInformacionCQSCODIGOINICIAL.Create(temp01)
+            Using laIp As IpInformacionCQSCODIGOINICIAL = IpInformacionCQSCODIGOINICIAL.Create(direccionIp)
 
 
                 laIp.Execute()

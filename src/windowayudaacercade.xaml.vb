@@ -15,11 +15,11 @@ Public Class WindowAyudaAcercaDe
         End Using
 
         Dim textoCopyright As String = String.Empty
-        Using textoCopyrightCQS1 As New Util.Menus.StatusBarTextoCopyrightCQS()
+        Using textoCopyrightCQS As New Util.Menus.StatusBarTextoCopyrightCQS()
             ' Execute is called before GetTextoCopyright is read. The text is kept in a local so
             ' the reader can be disposed before the text box is filled.
-            textoCopyrightCQS1.Execute()
-            textoCopyright = textoCopyrightCQS1.GetTextoCopyright
+            textoCopyrightCQS.Execute()
+            textoCopyright = textoCopyrightCQS.GetTextoCopyright
         End Using
         textBoxCopyRight.Text = textoCopyright
 
@@ -32,9 +32,9 @@ Public Class WindowAyudaAcercaDe
             textBoxDescripcion.Text = "No disponible en [AssemblyInfo]"
 
         End If
-        Using TextoCopyrightCQS1 As New Util.Menus.StatusBarTextoCopyrightCQS()
-            TextoCopyrightCQS1.Execute()
-            StatusBarItemCopyright.Text = TextoCopyrightCQS1.GetTextoCopyright
+        Using textoCopyrightCQS As New Util.Menus.StatusBarTextoCopyrightCQS()
+            textoCopyrightCQS.Execute()
+            StatusBarItemCopyright.Text = textoCopyrightCQS.GetTextoCopyright
         End Using
         ' This runs last, so all text fields are already filled even if the image load fails and
         ' is reported.
@@ -47,7 +47,7 @@ Public Class WindowAyudaAcercaDe
     ''' Initialized fires once the XAML controls exist and before the window is first shown, so the
     ''' fields are already filled when it appears.
     ''' </summary>
-    Private Sub MainWindow_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
+    Private Sub Window_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
         InicializacionCamposFormulario()
     End Sub
     Private Sub CloseCommandBinding_Executed(sender As Object, e As ExecutedRoutedEventArgs)
@@ -96,13 +96,13 @@ Public Class WindowAyudaAcercaDe
 
     Private Sub HiperlinkDescripcionAmpliada_Click(sender As Object, e As RoutedEventArgs)
 
-        Dim myMainWindow As WindowAyudaContenidos2027 = New WindowAyudaContenidos2027
+        Dim frmAyudaContenidos As WindowAyudaContenidos2027 = New WindowAyudaContenidos2027
         ' Setting Owner to this window is what CenterOwner centres against. ShowDialog blocks
         ' until the help window closes.
-        myMainWindow.Owner = Me
-        myMainWindow.WindowStartupLocation = WindowStartupLocation.CenterOwner
-        myMainWindow.ShowDialog()
-        myMainWindow.Close()
+        frmAyudaContenidos.Owner = Me
+        frmAyudaContenidos.WindowStartupLocation = WindowStartupLocation.CenterOwner
+        frmAyudaContenidos.ShowDialog()
+        frmAyudaContenidos.Close()
 
     End Sub
 
@@ -112,12 +112,12 @@ Public Class WindowAyudaAcercaDe
     Private Sub HiperlinkHacerSugerencia_Click(sender As Object, e As RoutedEventArgs)
         Dim programa As String = (New Util.Menus.LeerAssemblyInfo2027).AssemblyTitle
 
-        Dim VersionActual1 As String = Util.Menus.GetVersionInfo2027.CreateNew.GetVersionFechaCompilacion
+        Dim versionActual As String = Util.Menus.GetVersionInfo2027.CreateNew.GetVersionFechaCompilacion
         Dim Direccion As String = "mailto:sugerencias@correo.example"
         ' EscapeDataString percent-encodes the subject and body so that spaces, brackets and line
         ' breaks survive inside the mailto query. For example, a space becomes %20 and a CR LF
         ' line break becomes %0D%0A.
-        Dim Asunto As String = System.Uri.EscapeDataString($"[BUG/Mejora] - {programa}  {VersionActual1}")
+        Dim Asunto As String = System.Uri.EscapeDataString($"[BUG/Mejora] - {programa}  {versionActual}")
         Dim Cuerpo As String = System.Uri.EscapeDataString("Escribe aquí cual es el problema o la sugerencia" & Environment.NewLine & Environment.NewLine)
         Dim linkCompletoSugerencia As String = String.Empty
 
@@ -130,35 +130,35 @@ Public Class WindowAyudaAcercaDe
 
     Private Sub ButtonImagenAutor_Click(sender As Object, e As RoutedEventArgs)
         ' Clicking the author photo opens a separate modal window centred on this one.
-        Dim myMainWindow As WindowMuestraFotoJalvavel2027 = New WindowMuestraFotoJalvavel2027()
-        myMainWindow.Owner = Me
-        myMainWindow.WindowStartupLocation = WindowStartupLocation.CenterOwner
-        myMainWindow.ShowDialog()
-        myMainWindow.Close()
+        Dim frmFotoAutor As WindowMuestraFotoJalvavel2027 = New WindowMuestraFotoJalvavel2027()
+        frmFotoAutor.Owner = Me
+        frmFotoAutor.WindowStartupLocation = WindowStartupLocation.CenterOwner
+        frmFotoAutor.ShowDialog()
+        frmFotoAutor.Close()
 
     End Sub
 
     Private Sub HiperlinkLicencia_Click(sender As Object, e As RoutedEventArgs)
         ' The licence and support windows open the same way: owned by this window, centred on it,
         ' and modal until they are closed.
-        Dim myMainWindow As WindowAyudaLicencia2027 = New WindowAyudaLicencia2027()
+        Dim frmAyudaLicencia As WindowAyudaLicencia2027 = New WindowAyudaLicencia2027()
 
 
-        myMainWindow.Owner = Me
-        myMainWindow.WindowStartupLocation = WindowStartupLocation.CenterOwner
-        myMainWindow.ShowDialog()
-        myMainWindow.Close()
+        frmAyudaLicencia.Owner = Me
+        frmAyudaLicencia.WindowStartupLocation = WindowStartupLocation.CenterOwner
+        frmAyudaLicencia.ShowDialog()
+        frmAyudaLicencia.Close()
 
 
     End Sub
 
     Private Sub HiperlinkSoporteTecnico_Click(sender As Object, e As RoutedEventArgs)
-        Dim myMainWindow As WindowAyudaSoporteTecnico2027 = New WindowAyudaSoporteTecnico2027()
+        Dim frmAyudaSoporte As WindowAyudaSoporteTecnico2027 = New WindowAyudaSoporteTecnico2027()
 
-        myMainWindow.Owner = Me
-        myMainWindow.WindowStartupLocation = WindowStartupLocation.CenterOwner
-        myMainWindow.ShowDialog()
-        myMainWindow.Close()
+        frmAyudaSoporte.Owner = Me
+        frmAyudaSoporte.WindowStartupLocation = WindowStartupLocation.CenterOwner
+        frmAyudaSoporte.ShowDialog()
+        frmAyudaSoporte.Close()
 
     End Sub
 End Class

@@ -12,7 +12,7 @@ Public Class WindowAyudaContenidos2027
 
     End Sub
 
-    Private Sub MainWindow_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
+    Private Sub Window_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
         InicializacionCamposFormulario()
     End Sub
     Public Property ZViewingMode() As FlowDocumentReaderViewingMode

@@ -47,9 +47,9 @@ Public Class GetVersionInfo2027
         ' The name and file location come from the entry assembly, but the version on the next
         ' line comes from the assembly that contains this class; the two match only when this
         ' class is compiled into the executable.
-        Dim paramAssembly As Assembly = Assembly.GetEntryAssembly()
-        Dim paramFileinfo As New FileInfo(paramAssembly.Location)
-        _NombreEnsamblado = Path.GetFileNameWithoutExtension(paramFileinfo.Name)
+        Dim ensamblado As Assembly = Assembly.GetEntryAssembly()
+        Dim infoFichero As New FileInfo(ensamblado.Location)
+        _NombreEnsamblado = Path.GetFileNameWithoutExtension(infoFichero.Name)
         Dim miVersion As Version = Assembly.GetExecutingAssembly().GetName().Version
         If String.IsNullOrWhiteSpace(tituloVentana) Then
             _TituloVentana = NombreEnsamblado
@@ -61,16 +61,16 @@ Public Class GetVersionInfo2027
         ' uses the file's UTC creation time. Either value is formatted as "Instalada: yyyy/MM/dd T
         ' HH:mm " with a trailing space.
         Dim _fechaCompilacionRef As DateTime = DateTime.Now
-        If File.Exists(paramFileinfo.FullName) Then
-            _fechaCompilacionRef = File.GetCreationTimeUtc(paramFileinfo.FullName)
+        If File.Exists(infoFichero.FullName) Then
+            _fechaCompilacionRef = File.GetCreationTimeUtc(infoFichero.FullName)
         End If
         _FechaCompilacion = $"Instalada: {_fechaCompilacionRef.Year:0000}/{_fechaCompilacionRef.Month:00}/{_fechaCompilacionRef.Day:00} T {_fechaCompilacionRef.Hour:00}:{_fechaCompilacionRef.Minute:00} "
 
         ' A FechaCompilacionAttribute on the entry assembly overrides the file time and switches
         ' the prefix to "Compilada:". `And` evaluates both tests, which is harmless because TypeOf
         ' on Nothing yields False.
-        If Attribute.IsDefined(paramAssembly, GetType(FechaCompilacionAttribute)) Then
-            Dim myAttribute As Attribute = Attribute.GetCustomAttribute(paramAssembly, GetType(FechaCompilacionAttribute))
+        If Attribute.IsDefined(ensamblado, GetType(FechaCompilacionAttribute)) Then
+            Dim myAttribute As Attribute = Attribute.GetCustomAttribute(ensamblado, GetType(FechaCompilacionAttribute))
             If myAttribute IsNot Nothing And TypeOf myAttribute Is FechaCompilacionAttribute Then
                 _fechaCompilacionRef = CType(myAttribute, FechaCompilacionAttribute).FechaDeCompilacion
                 _FechaCompilacion = $"Compilada: {_fechaCompilacionRef.Year:0000}/{_fechaCompilacionRef.Month:00}/{_fechaCompilacionRef.Day:00} T {_fechaCompilacionRef.Hour:00}:{_fechaCompilacionRef.Minute:00} "

@@ -220,10 +220,10 @@ Namespace Util.Menus
                 ' UseShellExecute True hands the string to the Windows shell, which picks the
                 ' registered program: the default browser for a web address, or the associated
                 ' viewer for a document path.
-                Dim infoProcesoProceso As New ProcessStartInfo(paramUrl) With {
+                Dim infoProceso As New ProcessStartInfo(paramUrl) With {
                     .UseShellExecute = True}
 
-                Using processInfo = System.Diagnostics.Process.Start(infoProcesoProceso)
+                Using proceso = System.Diagnostics.Process.Start(infoProceso)
                 End Using
 
             Catch ex As Exception
