@@ -1,7 +1,6 @@
 Imports System.ComponentModel
 Imports System.IO
 Imports System.IO.Packaging
-Imports System.Printing
 Imports System.Reflection
 Imports System.Text.Json
 Imports System.Text.Json.Serialization
@@ -307,9 +306,7 @@ finCanExecute:
 
         ''##############################################
         ''###  Inicio <COMPONENT MENU> #################
-        Dim menu = New Menu
-        ' Replaces the empty Menu created on the line above with the fully built one.
-        menu = AuxCrearMenu()
+        Dim menu = AuxCrearMenu()
         ''Colocar el Menu en la parte superior.
         DockPanel.SetDock(menu, Dock.Top)
         ''--------------------------
@@ -426,11 +423,9 @@ finCanExecute:
         ''Inicio: Creación e Incialización FlowDocumentScrollViewer
         ''############################################################################
 
-        Dim objLocalFlowDocScrollViewr = New FlowDocumentScrollViewer With {.Document = localDocFD, .IsToolBarVisible = True}
-
         ' IsToolBarVisible shows the viewer's own toolbar, which offers zoom, above the
         ' document.
-        Return objLocalFlowDocScrollViewr
+        Return New FlowDocumentScrollViewer With {.Document = localDocFD, .IsToolBarVisible = True}
 
     End Function
 
@@ -850,7 +845,6 @@ finCanExecute:
         ' exception.
         Dim xpsDoc As XpsDocument = Nothing
         Dim xpsWriter As XpsDocumentWriter = Nothing
-        Dim ticket As PrintTicket = Nothing
         Dim objetoLocalDocViewer As DocumentViewer = Nothing
 
         ' Any exception is rethrown unchanged after Finally has closed the XPS document.
@@ -933,7 +927,6 @@ finCanExecute:
         Finally
 
             '''''<LIBERANDO Campos>####################################################################
-            If ticket IsNot Nothing Then ticket = Nothing
             ' Setting these locals to Nothing only drops references. Only xpsDoc gets a Close
             ' call.
             If xpsWriter IsNot Nothing Then xpsWriter = Nothing
@@ -970,13 +963,9 @@ finCanExecute:
     Private Shared Function AuxClonacionProfundaFlowDocument(ByVal paramFlowDocument As FlowDocument) As FlowDocument
         ''**** inicio: Función AuxClonacionProfunda(flowDocument)*****
 
-        Dim objetoLocaFlowDocumentOriginal As FlowDocument = paramFlowDocument
-
         ' XamlReader.Parse returns Object, so CType is needed. The parsed root is a
         ' FlowDocument because that is what XamlWriter wrote.
-        Dim objetoLocalClonado As FlowDocument = CType(XamlReader.Parse(XamlWriter.Save(objetoLocaFlowDocumentOriginal)), FlowDocument)
-
-        Return objetoLocalClonado
+        Return CType(XamlReader.Parse(XamlWriter.Save(paramFlowDocument)), FlowDocument)
         ''**** fin: Función AuxClonacionProfunda(flowDocument)*****
 
     End Function
@@ -988,13 +977,13 @@ finCanExecute:
     Private Shared Function AuxConvertirFlowDocumentToXPS(ByVal paramFlowDocument As FlowDocument) As XpsDocument
         ''**** inicio: Función AuxConvertir(flowDocument)-->XPS*****
 
-        Dim objetoLocaFlowDocumentClonado As FlowDocument = Nothing
+        Dim objetoLocalFlowDocumentClonado As FlowDocument = Nothing
         ' The package lives only in a MemoryStream, so nothing is written to disk here.
         Dim objetoLocalPackage As Package = Nothing
         Dim objetoLocalPackageUri As Uri = Nothing
 
         ''Clonación del documento
-        objetoLocaFlowDocumentClonado = AuxClonacionProfundaFlowDocument(paramFlowDocument)
+        objetoLocalFlowDocumentClonado = AuxClonacionProfundaFlowDocument(paramFlowDocument)
 
         '' # ===========================================objetoLocalPackage===========================================
         ''Creación de un objetoLocalPackage(Archivo) Open-ReadWrite en memoria para despues crear el XPS
@@ -1003,9 +992,6 @@ finCanExecute:
         '' # ===========================================objetoLocalPackageUri===========================================
         ''Creación *.Xps virtual(pack://temporal.xps).URI fija para el documento temporal
         objetoLocalPackageUri = New Uri("pack://temporal.xps")
-        Dim ticket As New PrintTicket With {
-                .PageOrientation = PageOrientation.Portrait
-            }
 
         '' ===========================================xpsDoc===========================================
         ''Añadido el objetoLocalPackage ReadWrite creado al localPackageURI y apuntando de PackageStore
@@ -1021,7 +1007,7 @@ finCanExecute:
 
         '' ===========================================xpsWriter===========================================
         ''Crear el Xps Writer asociado al XPS Document
-        XpsDocument.CreateXpsDocumentWriter(xpsDoc).Write(CType(objetoLocaFlowDocumentClonado, IDocumentPaginatorSource).DocumentPaginator)
+        XpsDocument.CreateXpsDocumentWriter(xpsDoc).Write(CType(objetoLocalFlowDocumentClonado, IDocumentPaginatorSource).DocumentPaginator)
 
         ' The XPS now holds the paginated copy. The caller reads it through
         ' GetFixedDocumentSequence.
@@ -1076,16 +1062,11 @@ finCanExecute:
                 ' in-memory XPS, then its fixed pages are copied into a file-based XPS at the
                 ' chosen path.
                 Case 3
-                    ' Only a second reference to the same document, not a copy.
-                    ' AuxConvertirFlowDocumentToXPS makes its own copy.
-                    Dim objetoLocalFlowDocProcesado As FlowDocument = paramFlowDocument
                     Dim principalXpsDocReader As XpsDocument = Nothing
-
-                    Dim objetoLocalXpsWriter As XpsDocumentWriter = Nothing
                     Try
 
                         '' Paso 5: Convertir el objeto FlowDocument a XPS.
-                        principalXpsDocReader = AuxConvertirFlowDocumentToXPS(objetoLocalFlowDocProcesado)
+                        principalXpsDocReader = AuxConvertirFlowDocumentToXPS(paramFlowDocument)
 
                         '' Paso 6: Grabado como Xps
                         Using xpsDoc As New XpsDocument(dlg.FileName, FileAccess.Write)
@@ -1104,20 +1085,12 @@ finCanExecute:
                         Throw
                     Finally
 
-                        If objetoLocalXpsWriter IsNot Nothing Then
-                            objetoLocalXpsWriter = Nothing
-                        End If
-
                         If principalXpsDocReader IsNot Nothing Then
                             ' Closes the in-memory XPS returned by
                             ' AuxConvertirFlowDocumentToXPS. The file document has already
                             ' been closed by its Using block.
                             principalXpsDocReader.Close() ' Liberar el archivo XPS
                             principalXpsDocReader = Nothing
-                        End If
-
-                        If objetoLocalFlowDocProcesado IsNot Nothing Then
-                            objetoLocalFlowDocProcesado = Nothing
                         End If
                     End Try
 

@@ -45,8 +45,7 @@ Public Class WindowAyudaLicencia2027
             Return Math.Round(ControlVisorTexto.Zoom, 0, MidpointRounding.AwayFromZero)
         End Get
         Set(value As Double)
-            Dim xValue As Double = Math.Round(value, 0, MidpointRounding.AwayFromZero)
-            ControlVisorTexto.Zoom = xValue
+            ControlVisorTexto.Zoom = Math.Round(value, 0, MidpointRounding.AwayFromZero)
         End Set
     End Property
 

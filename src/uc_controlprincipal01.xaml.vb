@@ -126,16 +126,16 @@ Public Class Uc_ControlPrincipal01
                 TextBoxDireccionIp.Text = laIp.DireccionIP
 
                 'Poner los valores de los objetos
-                Label_DireccionIP.Content = CType(laIp.DireccionIP, Object)
-                Label_Hostname.Content = CType(laIp.Hostname, Object)
-                Label_Region.Content = CType(laIp.Region, Object)
-                Label_Ciudad.Content = CType(laIp.Ciudad, Object)
-                Label_Pais.Content = CType(laIp.Pais, Object)
-                Label_LatitudLongitud.Content = CType(laIp.Latitud_Longitud, Object)
-                Label_Proveedor.Content = CType(laIp.Proveedor, Object)
-                Label_CodigoPostal.Content = CType(laIp.CodigoPostal, Object)
-                Label_HusoHorario.Content = CType(laIp.HusoHorario, Object)
-                Label_Readme.Content = CType(laIp.Readme, Object)
+                Label_DireccionIP.Content = laIp.DireccionIP
+                Label_Hostname.Content = laIp.Hostname
+                Label_Region.Content = laIp.Region
+                Label_Ciudad.Content = laIp.Ciudad
+                Label_Pais.Content = laIp.Pais
+                Label_LatitudLongitud.Content = laIp.Latitud_Longitud
+                Label_Proveedor.Content = laIp.Proveedor
+                Label_CodigoPostal.Content = laIp.CodigoPostal
+                Label_HusoHorario.Content = laIp.HusoHorario
+                Label_Readme.Content = laIp.Readme
 
             End Using
         Catch ex As Exception

@@ -119,9 +119,7 @@ Public Class WindowAyudaAcercaDe
         ' line break becomes %0D%0A.
         Dim Asunto As String = System.Uri.EscapeDataString($"[BUG/Mejora] - {programa}  {versionActual}")
         Dim Cuerpo As String = System.Uri.EscapeDataString("Escribe aquí cual es el problema o la sugerencia" & Environment.NewLine & Environment.NewLine)
-        Dim linkCompletoSugerencia As String = String.Empty
-
-        linkCompletoSugerencia = $"{Direccion}?subject={Asunto}&body={Cuerpo}"
+        Dim linkCompletoSugerencia As String = $"{Direccion}?subject={Asunto}&body={Cuerpo}"
 
         Dim lanzadorLinks As New Util.Menus.LanzarLink2027CQS(linkCompletoSugerencia)
         lanzadorLinks.Execute()

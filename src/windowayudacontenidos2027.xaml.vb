@@ -33,8 +33,7 @@ Public Class WindowAyudaContenidos2027
             Return Math.Round(ControlVisorTexto.Zoom, 0, MidpointRounding.AwayFromZero)
         End Get
         Set(value As Double)
-            Dim RedondeoACeroDecimales As Double = Math.Round(value, 0, MidpointRounding.AwayFromZero)
-            ControlVisorTexto.Zoom() = RedondeoACeroDecimales
+            ControlVisorTexto.Zoom = Math.Round(value, 0, MidpointRounding.AwayFromZero)
         End Set
     End Property
 

@@ -117,10 +117,9 @@ Namespace Util.Menus
         Public Shared Function Create(paramValorEntrada As String) As LanzarLink2027CQS
             ' The object initializer runs after the constructor, so the given input replaces the
             ' String.Empty the constructor stored.
-            Dim _LanzarLink2027CQS = New LanzarLink2027CQS With {
+            Return New LanzarLink2027CQS With {
             .campoValorEntradaString = paramValorEntrada
         }
-            Return _LanzarLink2027CQS
         End Function
 
         'CONSTRUCTOR PARAMETRIZADO PARA COMPATIBILIDAD CON JSON y  para futuras deserializaciones de mis Objetos DTO
